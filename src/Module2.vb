@@ -1563,8 +1563,8 @@ ErrorHandler:
         j1 = 1
         If SemiIndex(j1 + 1) - SemiIndex(j1) > 1 Then
             ZeilenStr = Trim(Mid(GesStr, SemiIndex(j1) + 1, SemiIndex(j1 + 1) - SemiIndex(j1) - 1))
-            If Len(ZeilenStr) > rstADODB.Fields(1).DefinedSize Then
-                ColStr = Mid(ZeilenStr, 1, rstADODB.Fields(1).DefinedSize)
+            If Len(ZeilenStr) > rstADODB.Fields(0).DefinedSize Then
+                ColStr = Mid(ZeilenStr, 1, rstADODB.Fields(0).DefinedSize)
             Else
                 ColStr = ZeilenStr
             End If
@@ -2882,7 +2882,6 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
-        protokoll_writer.Close()
         Resume Ende
     End Sub
 
