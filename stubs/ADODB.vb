@@ -69,7 +69,7 @@ Namespace ADODB
     End Class
 
     Public Class Field
-        Public ReadOnly Name As String
+        Friend ReadOnly Name As String
         ''' <summary>The column's type as it was created: NCHAR, NVARCHAR, NTEXT, INTEGER or DOUBLE.</summary>
         Friend ReadOnly Kind As String
         ''' <summary>The size a text column was created with, 0 for the other columns.</summary>

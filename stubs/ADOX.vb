@@ -72,7 +72,7 @@ Namespace ADOX
     End Class
 
     Public Class Column
-        Public Property Name As String
+        Friend Property Name As String
         Public Property [Type] As DataTypeEnum
         Public Property DefinedSize As Integer
         Public ReadOnly Properties As New Dictionary(Of String, [Property])(StringComparer.OrdinalIgnoreCase) From {
