@@ -87,7 +87,8 @@ Namespace ADODB
     ''' <summary>A table opened for appending rows: AddNew, set Fields(i).Value, Update.</summary>
     Public Class Recordset
         Private ActiveConnection As Connection
-        Private Table As String
+        ''' <summary>The INSERT of one row of the open table, its values @p0, @p1, ... in column order.</summary>
+        Private Insert As String
         Public ReadOnly Fields As New List(Of Field)
 
         Public Sub Open(ByVal Source As String, ByVal ActiveConnection As Connection, ByVal CursorType As CursorTypeEnum, ByVal LockType As LockTypeEnum)
@@ -102,7 +103,8 @@ Namespace ADODB
                 End Using
             End Using
             If Fields.Count = 0 Then Throw New ArgumentException("No table " & Source)
-            Table = Source
+            Insert = "INSERT INTO """ & Source.Replace("""", """""") & """ VALUES (" &
+                String.Join(", ", Fields.Select(Function(Column, i) "@p" & i)) & ")"
             Me.ActiveConnection = ActiveConnection
         End Sub
 
@@ -118,7 +120,7 @@ Namespace ADODB
         ''' a number column is stored as a number.
         ''' </summary>
         Public Sub Update()
-            Using Command As New SqliteCommand("", ActiveConnection.Database)
+            Using Command As New SqliteCommand(Insert, ActiveConnection.Database)
                 For Each Column As Field In Fields
                     Dim Value As Object = Column.Value
                     If Not IsDBNull(Value) Then
@@ -133,8 +135,6 @@ Namespace ADODB
                     End If
                     Command.Parameters.AddWithValue("@p" & Command.Parameters.Count, Value)
                 Next
-                Command.CommandText = "INSERT INTO """ & Table.Replace("""", """""") & """ VALUES (" &
-                    String.Join(", ", Command.Parameters.Cast(Of SqliteParameter).Select(Function(p) p.ParameterName)) & ")"
                 Command.ExecuteNonQuery()
             End Using
         End Sub
