@@ -34,7 +34,8 @@ Module Module2
 
     ''' <summary>
     ''' These recordsets are shared by the writers. GeoRouterImp_Neu opens them once per import and
-    ''' closes them after the read loop, so each line only appends a row.
+    ''' closes them after the read loop, so each line only appends a row. A writer whose line fails
+    ''' drops its new row, so that the next AddNew does not try to write it again.
     ''' </summary>
     Private tbl_router_country As New ADODB.Recordset
     Private tbl_router_postcode As New ADODB.Recordset
@@ -830,6 +831,9 @@ Module Module2
             GALSABEX_WebForm.Progress_Label.Text = ""
             protokoll_writer.WriteLine(MsgStr)
             protokoll_writer.WriteLine(" ")
+        Finally
+            ' On success and on error the connection is closed, so it keeps no hold on the database.
+            If cnADOX.State = ObjectStateEnum.adStateOpen Then cnADOX.Close()
         End Try
 
     End Function
@@ -924,7 +928,8 @@ Module Module2
 Ende:
         Exit Sub
 
-' The error path logs the function name and the raw input line, then Resume Ende clears the error.
+' The error path logs the function name and the raw input line, drops the new row and closes the
+' recordset, then Resume Ende clears the error.
 ' The caller sees schreiben_ok_flag = 0 and counts the line as failed, and the import goes on with
 ' the next line.
 ErrorHandler:
@@ -941,6 +946,8 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If rstADODB.EditMode = EditModeEnum.adEditAdd Then rstADODB.CancelUpdate()
+        If rstADODB.State = ObjectStateEnum.adStateOpen Then rstADODB.Close()
         Resume Ende
 
     End Sub
@@ -1061,6 +1068,7 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If tbl_router_socode.EditMode = EditModeEnum.adEditAdd Then tbl_router_socode.CancelUpdate()
         Resume Ende
     End Sub
 
@@ -1239,6 +1247,7 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If tbl_router_Customerr3osort.EditMode = EditModeEnum.adEditAdd Then tbl_router_Customerr3osort.CancelUpdate()
         Resume Ende
 
     End Sub
@@ -1423,6 +1432,7 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If tbl_router_depots.EditMode = EditModeEnum.adEditAdd Then tbl_router_depots.CancelUpdate()
         Resume Ende
 
     End Sub
@@ -1535,6 +1545,8 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If rstADODB.EditMode = EditModeEnum.adEditAdd Then rstADODB.CancelUpdate()
+        If rstADODB.State = ObjectStateEnum.adStateOpen Then rstADODB.Close()
         Resume Ende
     End Sub
 
@@ -1621,6 +1633,8 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If rstADODB.EditMode = EditModeEnum.adEditAdd Then rstADODB.CancelUpdate()
+        If rstADODB.State = ObjectStateEnum.adStateOpen Then rstADODB.Close()
         Resume Ende
 
     End Sub
@@ -1981,10 +1995,10 @@ Schleifenende:
             Kill(GeoRouter_Datenbankname)
         Else
             Router_OK_Flag = 1
-            GeoRouterImp_Neu = 1
             ' Compaction runs only after an accepted import and after GeoRouterCurrentDB is
             ' closed, because Jet cannot compact a database that still has an open connection.
-            Routerdatei_Entrümpeln()
+            ' Its result is the import's: 0 where the compacted copy did not take the database's place.
+            GeoRouterImp_Neu = Routerdatei_Entrümpeln()
             MsgStr = "Router-Daten eingelesen"
             Dim ib As Integer : For ib = 1 To 10000
                 GALSABEX_WebForm.Progress_Label.Text = MsgStr
@@ -2005,8 +2019,17 @@ Ende:
         Exit Function
 
 ' Errors outside the per-line writers end the whole import with result 0. The writers trap their
-' own errors, so a bad data line does not land here.
+' own errors, so a bad data line does not land here. What the import left open is closed, so the
+' next import can open it again.
 ErrorHandler:
+        If Not rdr Is Nothing Then rdr.Close()
+        If tbl_router_country.State = ObjectStateEnum.adStateOpen Then tbl_router_country.Close()
+        If tbl_router_postcode.State = ObjectStateEnum.adStateOpen Then tbl_router_postcode.Close()
+        If tbl_router_socode.State = ObjectStateEnum.adStateOpen Then tbl_router_socode.Close()
+        If tbl_router_depots.State = ObjectStateEnum.adStateOpen Then tbl_router_depots.Close()
+        If tbl_router_Customerr3osort.State = ObjectStateEnum.adStateOpen Then tbl_router_Customerr3osort.Close()
+        If tbl_router_Customerroute.State = ObjectStateEnum.adStateOpen Then tbl_router_Customerroute.Close()
+        If Not GeoRouterCurrentDB Is Nothing AndAlso GeoRouterCurrentDB.State = ObjectStateEnum.adStateOpen Then GeoRouterCurrentDB.Close()
         ResetMouse(GALSABEX_WebForm)
         GALSABEX_WebForm.Progress_Label.Text = ""
         GeoRouterImp_Neu = 0
@@ -2142,6 +2165,7 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If tbl_router_postcode.EditMode = EditModeEnum.adEditAdd Then tbl_router_postcode.CancelUpdate()
         Resume Ende
     End Sub
 
@@ -2364,6 +2388,7 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If tbl_router_Customerroute.EditMode = EditModeEnum.adEditAdd Then tbl_router_Customerroute.CancelUpdate()
         Resume Ende
     End Sub
 
@@ -2555,6 +2580,8 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If rstADODB.EditMode = EditModeEnum.adEditAdd Then rstADODB.CancelUpdate()
+        If rstADODB.State = ObjectStateEnum.adStateOpen Then rstADODB.Close()
         Resume Ende
 
     End Sub
@@ -2669,6 +2696,8 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If rstADODB.EditMode = EditModeEnum.adEditAdd Then rstADODB.CancelUpdate()
+        If rstADODB.State = ObjectStateEnum.adStateOpen Then rstADODB.Close()
         Resume Ende
     End Sub
 
@@ -2882,6 +2911,7 @@ ErrorHandler:
         protokoll_writer.WriteLine(" ")
         protokoll_writer.WriteLine(GesStr)
         protokoll_writer.WriteLine(" ")
+        If tbl_router_country.EditMode = EditModeEnum.adEditAdd Then tbl_router_country.CancelUpdate()
         Resume Ende
     End Sub
 
@@ -2911,9 +2941,9 @@ ErrorHandler:
     ''' <summary>
     ''' This compacts the router database into a temporary ".$$$" file next to it, deletes the
     ''' original, and moves the compacted copy into its place. No connection to the database may be
-    ''' open.
+    ''' open. It returns 1 once the compacted copy is in place, otherwise 0.
     ''' </summary>
-    Public Sub Routerdatei_Entrümpeln()
+    Public Function Routerdatei_Entrümpeln() As Integer
         Dim GRDatenbank_Name As String
         Dim DateinameStr As String
         Dim NameOhne As String
@@ -2968,6 +2998,7 @@ ErrorHandler:
         ' only the ".$$$" copy exists.
         Kill(GeoRouter_Datenbankname)
         File.Move(MsgStr, GeoRouter_Datenbankname)
+        Routerdatei_Entrümpeln = 1
         'Warten bis die Zeitlinie die Datei kopiert (hoffentlich) hat...
         MsgStr = ""
         Dim iw As Integer : For iw = 1 To 10000
@@ -2987,7 +3018,7 @@ ErrorHandler:
         ResetMouse(GALSABEX_WebForm)
 
 Ende:
-        Exit Sub
+        Exit Function
 
 ' Error 32755 skips the error display. Every other error is shown. In both cases the mouse pointer
 ' is reset.
@@ -2998,7 +3029,7 @@ ErrorHandler:
         End If
         Resume Ende
 
-    End Sub
+    End Function
 
     ''' <summary>
     ''' This parses the same four VERSION fields as Schreibe_in_Version_Tabelle into local strings,
@@ -3142,7 +3173,7 @@ ErrorHandler:
         ' Errors 53 and 76 are the runtime's "file not found" and "path not found". They mean no
         ' backup folder is configured, and no message is shown for them.
         If ErrorStr <> "53" And ErrorStr <> "76" Then
-            rdr.Close()
+            If Not rdr Is Nothing Then rdr.Close()
             ShowError()
             MsgBox("Funktion Check_Protokoll_Kopie_Pfad", MsgBoxStyle.Information)
         End If

@@ -10,6 +10,16 @@ Namespace ADODB
         adLockOptimistic = 3
     End Enum
 
+    Public Enum EditModeEnum
+        adEditNone = 0
+        adEditAdd = 2
+    End Enum
+
+    Public Enum ObjectStateEnum
+        adStateClosed = 0
+        adStateOpen = 1
+    End Enum
+
     Friend Module Jet
 
         ''' <summary>
@@ -66,6 +76,13 @@ Namespace ADODB
         Public Sub Close()
             Database.Close()
         End Sub
+
+        Public ReadOnly Property State As ObjectStateEnum
+            Get
+                Return If(Database IsNot Nothing AndAlso Database.State = Data.ConnectionState.Open,
+                          ObjectStateEnum.adStateOpen, ObjectStateEnum.adStateClosed)
+            End Get
+        End Property
     End Class
 
     Public Class Field
@@ -90,6 +107,14 @@ Namespace ADODB
         ''' <summary>The INSERT of one row of the open table, its values @p0, @p1, ... in column order.</summary>
         Private Insert As String
         Public ReadOnly Fields As New List(Of Field)
+        ''' <summary>adEditAdd from AddNew until the new row is written or cancelled.</summary>
+        Public ReadOnly Property EditMode As EditModeEnum = EditModeEnum.adEditNone
+
+        Public ReadOnly Property State As ObjectStateEnum
+            Get
+                Return If(ActiveConnection Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+            End Get
+        End Property
 
         Public Sub Open(ByVal Source As String, ByVal ActiveConnection As Connection, ByVal CursorType As CursorTypeEnum, ByVal LockType As LockTypeEnum)
             If Me.ActiveConnection IsNot Nothing Then Throw New InvalidOperationException("The recordset is already open")
@@ -108,11 +133,20 @@ Namespace ADODB
             Me.ActiveConnection = ActiveConnection
         End Sub
 
+        ''' <summary>Starts a new row. As with ADO, a new row still pending is written first.</summary>
         Public Sub AddNew()
             If ActiveConnection Is Nothing Then Throw New InvalidOperationException("The recordset is closed")
+            If EditMode = EditModeEnum.adEditAdd Then Update()
             For Each Column As Field In Fields
                 Column.Value = DBNull.Value
             Next
+            _EditMode = EditModeEnum.adEditAdd
+        End Sub
+
+        ''' <summary>Drops the new row. As with ADO, it fails where no new row is pending.</summary>
+        Public Sub CancelUpdate()
+            If EditMode <> EditModeEnum.adEditAdd Then Throw New InvalidOperationException("No new row to cancel")
+            _EditMode = EditModeEnum.adEditNone
         End Sub
 
         ''' <summary>
@@ -137,10 +171,12 @@ Namespace ADODB
                 Next
                 Command.ExecuteNonQuery()
             End Using
+            _EditMode = EditModeEnum.adEditNone
         End Sub
 
         Public Sub Close()
             ActiveConnection = Nothing
+            _EditMode = EditModeEnum.adEditNone
         End Sub
     End Class
 

@@ -115,9 +115,12 @@ Public Class Module2Tests
     Public Sub Eine_fehlerhafte_Zeile_zaehlt_als_Fehler_Zeile_und_das_Einlesen_geht_weiter()
         New_GeoRouter_Datenbank()
 
-        Assert.Equal(1, GeoRouterImp_Neu(Datei("route.txt", "COUNTRY;XX;;;;99999999999" & vbLf & "COUNTRY;DE;276" & vbLf & "#End")))
+        ' The failed row is dropped, so the next line of its table is written.
+        Assert.Equal(1, GeoRouterImp_Neu(Datei("route.txt", String.Join(vbLf,
+            "COUNTRY;XX;;;;99999999999", "COUNTRY;DE;276", "POSTALCODE;DE;01067;01099;NN", "POSTALCODE;DE;01100;01199;N", "#End"))))
         Assert.Equal({"DE"}, Abfrage("SELECT countrycode FROM country_table").Select(Function(z) CStr(z(0))))
-        Assert.Contains("Fehler-Zeilen: 1", Protokoll())
+        Assert.Equal({"01100"}, Abfrage("SELECT beginpostcode FROM postcode_table").Select(Function(z) CStr(z(0))))
+        Assert.Contains("Fehler-Zeilen: 2", Protokoll())
     End Sub
 
     <Fact>
@@ -130,6 +133,10 @@ Public Class Module2Tests
         Assert.Single(Abfrage("SELECT * FROM network_table"))
         ' Without a file the import's own error path answers.
         Assert.Equal(0, GeoRouterImp_Neu(""))
+        ' An error in the read loop, here a line of more fields than SemiIndex holds, ends the import,
+        ' and leaves nothing open that the next import needs.
+        Assert.Equal(0, GeoRouterImp_Neu(Datei("felder.txt", "NETWORK" & New String(";"c, 250) & vbLf & "#End")))
+        Assert.Equal(1, GeoRouterImp_Neu(Datei("route.txt", "NETWORK;NET" & vbLf & "#End")))
         ' A short file without an "#End" line is rejected, and the database deleted.
         Assert.Equal(0, GeoRouterImp_Neu(Datei("ohne_ende.txt", "NETWORK;NET" & vbCrLf)))
         Assert.Equal(0, Router_OK_Flag)
