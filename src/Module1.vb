@@ -36,12 +36,12 @@ Module Module1
 
     ''' <summary>Shows the current error in a message box.</summary>
     Public Sub ShowError()
-        MsgBox("Fehler " & Err().Number & ": " & Err().Description, MsgBoxStyle.Critical)
+        MsgBox("Fehler " & Err.Number & ": " & Err.Description, MsgBoxStyle.Critical)
     End Sub
 
     ''' <summary>Writes the current error to the log.</summary>
     Public Sub ShowError_Protokoll()
-        protokoll_writer.WriteLine("Fehler " & Err().Number & ": " & Err().Description)
+        protokoll_writer.WriteLine("Fehler " & Err.Number & ": " & Err.Description)
     End Sub
 
     ''' <summary>The file name with its extension: "C:\Daten\GeoRouter.mdb" gives "GeoRouter.mdb".</summary>

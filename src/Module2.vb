@@ -2035,7 +2035,7 @@ ErrorHandler:
         GeoRouterImp_Neu = 0
         ' The code's own message treats 3343 as a file in an unexpected format. Only that text is
         ' shown and logged, without the generic error report.
-        If Err().Number = 3343 Then
+        If Err.Number = 3343 Then
             'Datei liegt nicht im erwarteten Format vor
             MsgStr = "Datei liegt nicht im erwarteten Format vor"
             Dim ii As Integer : For ii = 1 To 10000
@@ -2050,7 +2050,7 @@ ErrorHandler:
         End If
 
         ' For 32755 the function returns 0 without any message or log entry.
-        If Err().Number = 32755 Then 'Aktion wurde abgebrochen
+        If Err.Number = 32755 Then 'Aktion wurde abgebrochen
             Exit Function
         End If
 
@@ -3024,7 +3024,7 @@ Ende:
 ' is reset.
 ErrorHandler:
         ResetMouse(GALSABEX_WebForm)
-        If Err().Number <> 32755 Then
+        If Err.Number <> 32755 Then
             ShowError()
         End If
         Resume Ende
@@ -3169,7 +3169,7 @@ ResumeHandler:
 ErrorHandler:
         'Datei nicht vorhanden: nichts gemacht
 
-        ErrorStr = Err().Number
+        ErrorStr = Err.Number
         ' Errors 53 and 76 are the runtime's "file not found" and "path not found". They mean no
         ' backup folder is configured, and no message is shown for them.
         If ErrorStr <> "53" And ErrorStr <> "76" Then
@@ -3202,9 +3202,9 @@ ErrorHandler:
 
         'ZielName vorbereiten
         If Mid(protokoll_kopie_pfad_str, Len(protokoll_kopie_pfad_str), 1) <> "\" Then
-            ZielName = protokoll_kopie_pfad_str & "\georoute_protokoll_" & Now().ToString("yyyyMMddHHmmss")
+            ZielName = protokoll_kopie_pfad_str & "\georoute_protokoll_" & Now.ToString("yyyyMMddHHmmss")
         Else
-            ZielName = protokoll_kopie_pfad_str & "georoute_protokoll_" & Now().ToString("yyyyMMddHHmmss")
+            ZielName = protokoll_kopie_pfad_str & "georoute_protokoll_" & Now.ToString("yyyyMMddHHmmss")
         End If
 
         FileCopy(PfadName, ZielName)
