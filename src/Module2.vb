@@ -1838,7 +1838,7 @@ Routerdatei_in_Ordnung:
                 Kennung = Trim(Mid(GesStr, SemiIndex(j1) + 1, SemiIndex(j1 + 1) - SemiIndex(j1) - 1))
             End If
 
-            If UCase(Kennung) = UCase("VERSION") Then
+            If UCase(Kennung) = "VERSION" Then
                 Schreibe_in_Version_Tabelle(GesStr)
                 ' Every writer sets schreiben_ok_flag to 0 on entry and to 1 only after its Update
                 ' succeeded. Checking the flag right after each call is how a failed line is
@@ -1849,7 +1849,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("COUNTRY") Then
+            If UCase(Kennung) = "COUNTRY" Then
                 Schreibe_in_Country_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1857,7 +1857,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("POSTALCODE") Then
+            If UCase(Kennung) = "POSTALCODE" Then
                 Schreibe_in_Postcode_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1865,7 +1865,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("CUSTOMERROUTE") Then
+            If UCase(Kennung) = "CUSTOMERROUTE" Then
                 Schreibe_in_Customerroute_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1873,7 +1873,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("BUSINESSUNIT") Then
+            If UCase(Kennung) = "BUSINESSUNIT" Then
                 Schreibe_in_Businessunit_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1881,7 +1881,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("ASCODE") Then
+            If UCase(Kennung) = "ASCODE" Then
                 Schreibe_in_Ascode_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1889,7 +1889,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("SOCODE") Then
+            If UCase(Kennung) = "SOCODE" Then
                 Schreibe_in_Socode_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1897,7 +1897,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("CUSTOMERR3OSORT") Then
+            If UCase(Kennung) = "CUSTOMERR3OSORT" Then
                 Schreibe_in_Customerr3osort_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1905,7 +1905,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("DEPOTS") Then
+            If UCase(Kennung) = "DEPOTS" Then
                 Schreibe_in_Depots_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1913,7 +1913,7 @@ Routerdatei_in_Ordnung:
                 GoTo Schleifenende
             End If
 
-            If UCase(Kennung) = UCase("NETWORK") Then
+            If UCase(Kennung) = "NETWORK" Then
                 Schreibe_in_Network_Tabelle(GesStr)
                 If schreiben_ok_flag = 0 Then
                     fehler_zeilen = fehler_zeilen + 1
@@ -1922,8 +1922,8 @@ Routerdatei_in_Ordnung:
             End If
 
             ' This test is case-sensitive and matches anywhere in the record type, so the file
-            ' must contain SOSERVICEINFO in capitals. UCase on the literal changes nothing.
-            KennungInd = InStr(1, Kennung, UCase("SOSERVICEINFO"), CompareMethod.Binary)
+            ' must contain SOSERVICEINFO in capitals.
+            KennungInd = InStr(1, Kennung, "SOSERVICEINFO", CompareMethod.Binary)
             If KennungInd >= 1 Then
                 ' Kennung beinhaltet "SOSERVICEINFO"
 
