@@ -59,9 +59,8 @@ Module Module2
         ' Get access to the parent Catalog object.
         Dim cat As New ADOX.Catalog
         Dim tblADOX As ADOX.Table
-        Dim colADOX As New ADOX.Column
+        Dim colADOX As ADOX.Column
         Dim idxADOX As ADOX.Index
-        Dim rstADODB As New ADODB.Recordset
         Dim MsgStr As String
 
         Try
@@ -2815,13 +2814,11 @@ ErrorHandler:
         j1 = 7
         If SemiIndex(j1 + 1) - SemiIndex(j1) > 1 Then
             ZeilenStr = Trim(Mid(GesStr, SemiIndex(j1) + 1, SemiIndex(j1 + 1) - SemiIndex(j1) - 1))
-
-            ColStr = ZeilenStr
-            If Len(ColStr) = 0 Then
+            If Len(ZeilenStr) = 0 Then
                 tbl_router_country.Fields(6).Value = DBNull.Value
             Else
-                If IsNumeric(ColStr) Then
-                    tbl_router_country.Fields(6).Value = ColStr
+                If IsNumeric(ZeilenStr) Then
+                    tbl_router_country.Fields(6).Value = ZeilenStr
                 End If
             End If
         End If
@@ -3079,7 +3076,7 @@ ErrorHandler:
                 ValidFromStr = ""
             Else
                 If IsNumeric(ZeilenStr) Then
-                    ValidFromStr = CStr(ZeilenStr)
+                    ValidFromStr = ZeilenStr
                 End If
             End If
         End If
