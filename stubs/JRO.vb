@@ -8,8 +8,8 @@ Namespace JRO
         ''' Writes a compacted copy of the source database to the target's file. As with Jet, it fails
         ''' where that file already exists.
         ''' </summary>
-        Public Sub CompactDatabase(ByVal SourceConnection As String, ByVal Destconnection As String)
-            Dim Target As String = ADODB.Jet.DataSource(Destconnection)
+        Public Sub CompactDatabase(ByVal SourceConnection As String, ByVal DestConnection As String)
+            Dim Target As String = ADODB.Jet.DataSource(DestConnection)
             If File.Exists(Target) Then Throw New IOException(Target & " already exists")
             Using Source As SqliteConnection = ADODB.Jet.Open(SourceConnection)
                 Using Command As New SqliteCommand("VACUUM INTO @target", Source)
